@@ -233,14 +233,13 @@ Public Class SolroRen
                     Value = ""
                 End If
 
-                If Not xml_store.Attributes("LandLine").Value Is Nothing AndAlso xml_store.Attributes("CityName").Value <> "" Then
+                If Not xml_store.Attributes("LandLine").Value Is Nothing AndAlso xml_store.Attributes("LandLine").Value <> "" Then
                     Value &= "Ph.No:" & xml_store.Attributes("LandLine").Value & ","
                 End If
-                If Not xml_store.Attributes("Mobile").Value Is Nothing AndAlso xml_store.Attributes("Pincode").Value <> "" Then
+                If Not xml_store.Attributes("Mobile").Value Is Nothing AndAlso xml_store.Attributes("Mobile").Value <> "" Then
                     Value &= xml_store.Attributes("Mobile").Value
                 End If
-                ' Skips the phone line when it holds nothing, or only the "Ph.No:," label left by
-                ' an empty landline and no mobile.
+                ' Skips the phone line when the store has neither a landline nor a mobile.
                 If Not Value = "" AndAlso Not Value = "Ph.No:," Then
                     Writer.WriteLine(Value.PadLeft(20 + (Value.Length / 2)))
                     Value = ""
@@ -344,7 +343,7 @@ Public Class SolroRen
             Next
             Writer.WriteLine(Line_Char)
             Value = ""
-            If Not HeaderNode.Attributes("ROD").Value Is Nothing AndAlso CDbl(HeaderNode.Attributes("ROD").Value) <> 0 AndAlso HeaderNode.Attributes("ROD").Value <> "" Then
+            If Not HeaderNode.Attributes("ROD").Value Is Nothing AndAlso HeaderNode.Attributes("ROD").Value <> "" AndAlso CDbl(HeaderNode.Attributes("ROD").Value) <> 0 Then
                 Value &= "ROD  :"
                 ' "ROD  :" (6) plus 34 fills the 40-column line. The line appears only when ROD is
                 ' nonzero.
@@ -388,8 +387,8 @@ Public Class SolroRen
                 Writer.WriteLine(Value)
                 Value = ""
             Next
-            ' The empty test precedes CDbl here, so an empty BalancePaid skips the line rather
-            ' than failing conversion.
+            ' As for ROD, the empty test precedes CDbl, so an empty BalancePaid skips the line
+            ' rather than failing conversion.
             If Not HeaderNode.Attributes("BalancePaid").Value Is Nothing AndAlso HeaderNode.Attributes("BalancePaid").Value <> "" AndAlso CDbl(HeaderNode.Attributes("BalancePaid").Value) <> 0 Then
                 Writer.WriteLine()
                 Value &= "Balance".PadRight(15)
@@ -449,7 +448,7 @@ Public Class SolroRen
                     For Each Str As String In asd
                         If Str.Length > 40 Then
                             ' Lines over 40 characters go to Split2Max with the page width.
-                            Writer.WriteLine(Str.Split2Max(40))
+                            Writer.WriteLine(StringExten.Split2Max(Str, 40))
                         Else : Writer.WriteLine(IIf(Str.Substring(0, 1) = " ", Str.Substring(1, Str.Length - 1), Str))
                         End If
                     Next
