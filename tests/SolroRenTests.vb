@@ -1,10 +1,10 @@
 Public Class SolroRenTests
 
     Private Shared ReadOnly Receipts As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "receipts")).FullName
+    Private Shared ReadOnly Folder As String = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../examples/PrintBill/"))
 
     ' Prints a bill through the example's page, as the host does, and returns what CreatePrint returns.
     Private Shared Function Print(ByVal StoreCode As String, ByVal BillDate As String, ByVal Series As String, ByVal Number As String, ByVal Type As String) As Object
-        Dim Folder = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../examples/PrintBill/"))
         Return PrintBill.Run(Folder, {Receipts, StoreCode, "1", BillDate, Series, Number, Type})
     End Function
 

@@ -4,7 +4,7 @@
 Public Module PrintBill
 
     Sub Main(ByVal args As String())
-        Console.WriteLine(Run(Path.GetDirectoryName(Path.GetDirectoryName(AppDomain.CurrentDomain.BaseDirectory.TrimEnd("/"c, "\"c)) & "/"), args))
+        Console.WriteLine(Run(Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..")), args))
     End Sub
 
     ' Makes the application over Folder, the folder above the program's bin, and prints there.
