@@ -439,6 +439,7 @@ Public Class SolroRen
 
                     Dim reader As New StreamReader(System.Web.HttpContext.Current.Server.MapPath("/shopaid/billpages/bills/Terms/" & Helper.GetParentFolderName() & "/GVTerms.txt"))
                     Dim strText As String = reader.ReadToEnd().ToString()
+                    reader.Close()
                     ' LF is turned into a space, and Split then receives vbCrLf as a single Char,
                     ' which is vbCr. So a CRLF file splits on CR, and every line after the first
                     ' starts with the space left from its LF.

@@ -70,6 +70,8 @@ Valid once, before its expiry date.
 
 " & Chr(27) & "i"
         Assert.Equal(Expected.Split(vbLf), Receipt("A101"))
+        ' The print closes the terms file again, so it can be opened for sole use.
+        File.Open(Path.Combine(Folder, "shopaid/billpages/bills/Terms/SolroRen/GVTerms.txt"), FileMode.Open, FileAccess.ReadWrite, FileShare.None).Close()
     End Sub
 
     <Fact>
