@@ -46,7 +46,7 @@ Public Class SolroRen
         Dim xmlDoc_detail_result As XmlDocument
         Dim Line_Char As String = "----------------------------------------"
         Dim xmlDoc_customer, xmlDoc_store As String
-        Dim xmlDoc_tg As XmlDocument
+        Dim xmlDoc_details As XmlDocument
         Dim Header_Str As String
         Dim HeaderNode As XmlNode
         Dim xmlDoc_header As XmlDocument
@@ -75,7 +75,7 @@ Public Class SolroRen
         Dim TaxBreakupNodes As XmlNodeList
         Dim Date_TransactionDate, Str_BillTime4Tag, Value1 As String
         Dim Print_FormatFunc As String
-        Dim BinnacleFileStream As FileStream
+        Dim PrintFileStream As FileStream
         Dim Writer As StreamWriter
         Try
             ErrorCheck = "PlsGetConnection"
@@ -102,14 +102,14 @@ Public Class SolroRen
             xmlParam.Add("SCode", Print_StoreCode)
 
             ErrorCheck = "BillCreation"
-            Dim str_ErrorFilePath As String
+            Dim str_PrintFilePath As String
             ' The file name is the series followed by the number, e.g. series "A" and number 123
             ' give "A123.Txt" in FilePath. FileMode.Create truncates an existing file, so a
             ' reprint replaces the earlier text.
-            str_ErrorFilePath = String.Concat(Print_FilePath, "\", Print_TransactionSeries, Print_TransactionNumber, ".Txt")
-            BinnacleFileStream = New FileStream(str_ErrorFilePath, FileMode.Create, IO.FileAccess.Write, FileShare.Write)
+            str_PrintFilePath = String.Concat(Print_FilePath, "\", Print_TransactionSeries, Print_TransactionNumber, ".Txt")
+            PrintFileStream = New FileStream(str_PrintFilePath, FileMode.Create, IO.FileAccess.Write, FileShare.Write)
             ' The StreamWriter over a stream writes UTF-8 without a byte-order mark.
-            Writer = New StreamWriter(BinnacleFileStream)
+            Writer = New StreamWriter(PrintFileStream)
 
             Header_Str = BillPrintHelper.GetBillCopyHeader4Print(Con, xmlParam, 2)
             xmlDoc_header = New XmlDocument
@@ -143,9 +143,9 @@ Public Class SolroRen
                 ' The procedure result must contain the CustomerDetails tag. Otherwise the header
                 ' XML and the procedure name are thrown as the error.
                 If xmlDoc_customer.Contains("<CustomerDetails>") Then
-                    xmlDoc_tg = New XmlDocument
-                    xmlDoc_tg.LoadXml(xmlDoc_customer)
-                    xml_customer = xmlDoc_tg.DocumentElement.SelectSingleNode("//CustomerDetails/Customer")
+                    xmlDoc_details = New XmlDocument
+                    xmlDoc_details.LoadXml(xmlDoc_customer)
+                    xml_customer = xmlDoc_details.DocumentElement.SelectSingleNode("//CustomerDetails/Customer")
                 Else : Throw New ApplicationException(String.Concat(Header_Str, " - ", "ssp_GetCustomerDetails4PrintOut"))
                 End If
             End If
@@ -156,9 +156,9 @@ Public Class SolroRen
             If StoreCode <> "" And Not StoreCode Is Nothing Then
                 xmlDoc_store = Helper.GetResult4StoredProcedure("ssp_GetStoreDetails4PrintOut", StoreCode)
                 If xmlDoc_store.Contains("<StoreDetails>") Then
-                    xmlDoc_tg = New XmlDocument
-                    xmlDoc_tg.LoadXml(xmlDoc_store)
-                    xml_store = xmlDoc_tg.DocumentElement.SelectSingleNode("//StoreDetails/Store")
+                    xmlDoc_details = New XmlDocument
+                    xmlDoc_details.LoadXml(xmlDoc_store)
+                    xml_store = xmlDoc_details.DocumentElement.SelectSingleNode("//StoreDetails/Store")
                 Else : Throw New ApplicationException(String.Concat(Header_Str, " - ", "ssp_GetStoreDetails4PrintOut"))
                 End If
             End If
@@ -444,9 +444,9 @@ Public Class SolroRen
                     ' which is vbCr. So a CRLF file splits on CR, and every line after the first
                     ' starts with the space left from its LF.
                     strText = strText.Replace(vbLf, " ")
-                    Dim asd As String() = strText.Split(vbCrLf)
+                    Dim TermsLines As String() = strText.Split(vbCrLf)
 
-                    For Each Str As String In asd
+                    For Each Str As String In TermsLines
                         If Str.Length > 40 Then
                             ' Lines over 40 characters go to Split2Max with the page width.
                             Writer.WriteLine(StringExten.Split2Max(Str, 40))
@@ -486,8 +486,8 @@ Public Class SolroRen
             If Not Writer Is Nothing Then
                 Writer.Close()
             End If
-            If Not BinnacleFileStream Is Nothing Then
-                BinnacleFileStream.Close()
+            If Not PrintFileStream Is Nothing Then
+                PrintFileStream.Close()
             End If
         End Try
     End Function
