@@ -283,7 +283,7 @@ Public Class SolroRen
             Writer.WriteLine(Print_Type.PadLeft((Print_PageWidth / 2) + (Print_Type.Length / 2)))
             Writer.WriteLine(Line_Char)
             Value = ""
-            Value1 = Left(Trim(String.Concat("Date :", Str_BillTime4Tag)), 23).PadRight(23)
+            Value1 = Left(Trim(String.Concat("Date :", Str_BillTime4Tag)), Print_DblFieldWidth).PadRight(Print_DblFieldWidth)
             Value &= Value1.PadRight(Print_DblFieldWidth)
             Value1 = "Bill No:"
             Value &= Value1
@@ -447,9 +447,9 @@ Public Class SolroRen
                     Dim TermsLines As String() = strText.Split(vbCrLf)
 
                     For Each Str As String In TermsLines
-                        If Str.Length > 40 Then
-                            ' Lines over 40 characters go to Split2Max with the page width.
-                            Writer.WriteLine(StringExten.Split2Max(Str, 40))
+                        If Str.Length > Print_PageWidth Then
+                            ' Lines wider than the page go to Split2Max.
+                            Writer.WriteLine(StringExten.Split2Max(Str, Print_PageWidth))
                         Else : Writer.WriteLine(IIf(Str.Substring(0, 1) = " ", Str.Substring(1, Str.Length - 1), Str))
                         End If
                     Next
