@@ -278,15 +278,14 @@ Public Class SolroRen
             ' Produces "dd/MM/yy HH:mm:ss", 17 characters. With "Date :" that makes exactly 23,
             ' the double field width. "Bill No:" (8) and the 9-wide number then fill the 40
             ' columns.
-            Str_BillTime4Tag = String.Concat(Format(CDate(Date_TransactionDate), "dd/MM/yy").ToString, " ", Format(CDate(Str_BillTime4Tag), "HH:mm:ss").ToString)
+            Str_BillTime4Tag = String.Concat(Format(CDate(Date_TransactionDate), "dd/MM/yy"), " ", Format(CDate(Str_BillTime4Tag), "HH:mm:ss"))
 
             Writer.WriteLine(Print_Type.PadLeft((Print_PageWidth / 2) + (Print_Type.Length / 2)))
             Writer.WriteLine(Line_Char)
             Value = ""
             Value1 = Left(Trim(String.Concat("Date :", Str_BillTime4Tag)), Print_DblFieldWidth).PadRight(Print_DblFieldWidth)
             Value &= Value1.PadRight(Print_DblFieldWidth)
-            Value1 = "Bill No:"
-            Value &= Value1
+            Value &= "Bill No:"
             Value1 = String.Concat(Print_TransactionSeries, CStr(Print_TransactionNumber))
             Value &= Value1.PadLeft(9)
             Writer.WriteLine(Value)
@@ -298,8 +297,7 @@ Public Class SolroRen
                     ' padded to 23. "Mem No :" and a 9-wide code complete 40 columns.
                     Value &= Left(RTrim(Value1), Print_WideFieldWidth).PadRight(Print_DblFieldWidth)
                     If Not xml_customer.Attributes("CustomerCode").Value Is Nothing Then
-                        Value1 = "Mem No :"
-                        Value &= Value1
+                        Value &= "Mem No :"
                         Value1 = xml_customer.Attributes("CustomerCode").Value
                         Value &= Value1.PadLeft(9)
                     End If
@@ -438,7 +436,7 @@ Public Class SolroRen
                 If File.Exists(System.Web.HttpContext.Current.Server.MapPath("/shopaid/billpages/bills/Terms/" & Helper.GetParentFolderName() & "/GVTerms.txt")) Then
 
                     Dim reader As New StreamReader(System.Web.HttpContext.Current.Server.MapPath("/shopaid/billpages/bills/Terms/" & Helper.GetParentFolderName() & "/GVTerms.txt"))
-                    Dim strText As String = reader.ReadToEnd().ToString()
+                    Dim strText As String = reader.ReadToEnd()
                     reader.Close()
                     ' LF is turned into a space, and Split then receives vbCrLf as a single Char,
                     ' which is vbCr. So a CRLF file splits on CR, and every line after the first
